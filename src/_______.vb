@@ -94,9 +94,8 @@ Module ゆーてぃりてぃ
     Public Function SetFlag(ByVal 元値 As ULong, 桁 As Integer, 書き込み値 As Integer) As ULong
         Dim NewValue As ULong
         桁 = (7 - 桁) * 4
-        書き込み値 = 書き込み値 << 桁
         NewValue = 元値 And &HFFFFFFFFUL - (&HF << 桁)
-        Return NewValue + 書き込み値
+        Return NewValue + (CULng(書き込み値) << 桁)
     End Function
 
 

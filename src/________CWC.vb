@@ -144,7 +144,7 @@ Module コード書式変換_CWC
                                     Result += 4
                                     CodeState.CodeType = CT_通常
                                 Case 2, 3
-                                    Select Case GetFlag(C言語0x変換(LS(i)(1)), 1)
+                                    Select Case GetFlag(C言語0x変換(LS(i)(2)), 0)
                                         Case 0
                                             Result += 3
                                         Case 2
@@ -784,13 +784,13 @@ Module コード書式変換_CWC
                                                 Case 1
                                                     Select Case GetFlag(C言語0x変換(LS(i)(2)), 0)
                                                         Case 0
-                                                            Result.Append(String.Format("_M 0x9{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000, C言語0x変換(LS(i)(1)) And &HFF))
+                                                            Result.Append(String.Format("_M 0x9{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000 - 1, C言語0x変換(LS(i)(1)) And &HFF))
                                                         Case 1
-                                                            Result.Append(String.Format("_M 0xA{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000, C言語0x変換(LS(i)(1)) And &HFF))
+                                                            Result.Append(String.Format("_M 0xA{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000 - 1, C言語0x変換(LS(i)(1)) And &HFF))
                                                         Case 2
-                                                            Result.Append(String.Format("_M 0x7{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000, C言語0x変換(LS(i)(1)) And &HFF))
+                                                            Result.Append(String.Format("_M 0x7{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000 - 1, C言語0x変換(LS(i)(1)) And &HFF))
                                                         Case 3
-                                                            Result.Append(String.Format("_M 0x8{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000, C言語0x変換(LS(i)(1)) And &HFF))
+                                                            Result.Append(String.Format("_M 0x8{0,7:X7} 0x00FF{1,2:X2}00" + vbCrLf, (C言語0x変換(LS(i)(2)) And &HFFFFFFF) + &H8800000 - 1, C言語0x変換(LS(i)(1)) And &HFF))
                                                     End Select
                                             End Select
                                     End Select
@@ -1106,13 +1106,13 @@ Module コード書式変換_CWC
     End Function
 
     ''' <summary>
-    ''' Returns the full path of Name plus .txt inside code\cwc_conv\, or Nothing when the name
+    ''' Returns the full path of Name plus .txt inside code/cwc_conv/, or Nothing when the name
     ''' leads out of that folder, for example through "..". The base resolves against the current
     ''' directory, not the program folder. Characters that are invalid in a path make Path.Combine
     ''' or GetFullPath throw, and nothing here catches it.
     ''' </summary>
     Private Function GetCodeFilePath(ByVal Name As String) As String
-        Dim BaseDir As String = System.IO.Path.GetFullPath("code\cwc_conv\")
+        Dim BaseDir As String = System.IO.Path.GetFullPath("code/cwc_conv/")
         Dim FullPath As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(BaseDir, Name + ".txt"))
         ' The trailing separator on BaseDir keeps a sibling folder such as cwc_conv2 from passing
         ' the prefix test.
@@ -1129,7 +1129,7 @@ Module コード書式変換_CWC
         '_SでCodeファイルを識別して名前別に分割する処理
 
         '改行の統一
-        System.IO.Directory.CreateDirectory("code\cwc_conv\")
+        System.IO.Directory.CreateDirectory("code/cwc_conv/")
         CodeString = CodeString.Replace(vbCrLf, vbLf)
         CodeString = CodeString.Replace(vbCr, vbLf)
 

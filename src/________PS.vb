@@ -26,6 +26,9 @@ Module コード書式変換_PS
     Private Const CT_シリアルXT As Integer = 3
     Private Const CT_コピー As Integer = 4
 
+    '変換中の文の最終行
+    Private LineLength As Integer
+
     ''' <summary>
     ''' Counts how many output lines PSPAR2PME emits for input lines Start through Start+Length. The
     ''' result becomes the skip count of a _TES line, so each count here must match the number of
@@ -40,6 +43,7 @@ Module コード書式変換_PS
         CodeState.CodeType = CT_通常
         ' The range is inclusive, so a Length of 1 scans two input lines.
         For Counter = Start To Start + Length
+            If Counter > LineLength Then Exit For
             If (LS(Counter).Length >= 2) Then
                 If ((Check_16進数(LS(Counter)(0)) And Check_16進数(LS(Counter)(1))) = 1) Then
                     ' Bits 28-31 select the code type, bits 24-27 a subtype, and the low 24 bits
@@ -161,6 +165,7 @@ Module コード書式変換_PS
         Dim Counter3 As Integer
 
         CodeState.CodeType = CT_通常
+        LineLength = LineS.Length - 1
         For Counter = 0 To LineS.Length - 1
             ' Only the first two space-separated fields of a line are examined. Any further fields
             ' are ignored.
