@@ -20,10 +20,12 @@ static MonoObject *property(MonoObject *obj, const char *name)
 
 int SendMessage(intptr_t hWnd, int Msg, int wParam, int lParam)
 {
+    if (wParam != -1 || (Msg != EM_LINEFROMCHAR && Msg != EM_LINEINDEX))
+        return 0;
     MonoClass *control = mono_class_from_name(mono_image_loaded("System.Windows.Forms"), "System.Windows.Forms", "Control");
     void *args[] = { &hWnd };
     MonoObject *box = mono_runtime_invoke(mono_class_get_method_from_name(control, "FromHandle", 1), NULL, args, NULL);
-    if (box == NULL || wParam != -1 || (Msg != EM_LINEFROMCHAR && Msg != EM_LINEINDEX))
+    if (box == NULL)
         return 0;
     MonoString *text = (MonoString *)property(box, "Text");
     int start = *(int *)mono_object_unbox(property(box, "SelectionStart"));

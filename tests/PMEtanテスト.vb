@@ -11,8 +11,8 @@ Public Class PMEtanテスト
         一時フォルダで実行(
             Sub()
                 分割("_S A" & vbCrLf & "_CN0 無限体力" & vbCrLf & "_S B" & vbCrLf & "_CN0 y")
-                Assert.Equal("_CN0 無限体力" & vbCrLf & "_END" & vbCrLf, IO.File.ReadAllText("code/cwc_conv/A.txt", Text.Encoding.GetEncoding("Shift-JIS")))
-                Assert.Equal("_CN0 y" & vbCrLf & "_END" & vbCrLf, IO.File.ReadAllText("code/cwc_conv/B.txt"))
+                Assert.Equal(行("_CN0 無限体力", "_END"), IO.File.ReadAllText("code/cwc_conv/A.txt", Text.Encoding.GetEncoding("Shift-JIS")))
+                Assert.Equal(行("_CN0 y", "_END"), IO.File.ReadAllText("code/cwc_conv/B.txt"))
             End Sub)
     End Sub
 
@@ -21,7 +21,7 @@ Public Class PMEtanテスト
         一時フォルダで実行(
             Sub()
                 分割("_S A" & vbCrLf & "_S ../x" & vbCrLf & "_CN0 y")
-                Assert.Equal("_S ../x" & vbCrLf & "_CN0 y" & vbCrLf & "_END" & vbCrLf, IO.File.ReadAllText("code/cwc_conv/A.txt"))
+                Assert.Equal(行("_S ../x", "_CN0 y", "_END"), IO.File.ReadAllText("code/cwc_conv/A.txt"))
                 Assert.False(IO.File.Exists("code/x.txt"))
             End Sub)
     End Sub

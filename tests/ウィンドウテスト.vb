@@ -14,19 +14,19 @@ Public Class ウィンドウテスト
 
     <Fact>
     Public Sub CWC2PMEボタン()
-        Assert.Equal("_CN0 Infinite HP " & vbCrLf & "_NWR 0x80000000 0x00012345 0x0000270F" & vbCrLf,
+        Assert.Equal(行("_CN0 Infinite HP ", "_NWR 0x80000000 0x00012345 0x0000270F"),
                      ボタンで変換("_C0 Infinite HP" & vbCrLf & "_L 0x20012345 0x0000270F", Function(F) F.CWC2PMEボタン))
     End Sub
 
     <Fact>
     Public Sub CWC2PARボタン()
-        Assert.Equal("_C0 Infinite HP " & vbCrLf & "_M 0x08812345 0x0000270F" & vbCrLf,
+        Assert.Equal(行("_C0 Infinite HP ", "_M 0x08812345 0x0000270F"),
                      ボタンで変換("_C0 Infinite HP" & vbCrLf & "_L 0x20012345 0x0000270F", Function(F) F.CWC2PARボタン))
     End Sub
 
     <Fact>
     Public Sub PSPAR2PMEボタン()
-        Assert.Equal("Max money" & vbCrLf & "_NWR 0x40000000 0x00012345 0x0000270F" & vbCrLf,
+        Assert.Equal(行("Max money", "_NWR 0x40000000 0x00012345 0x0000270F"),
                      ボタンで変換("Max money" & vbCrLf & "80012345 270F", Function(F) F.PSPAR2PMEボタン))
     End Sub
 
@@ -39,7 +39,7 @@ Public Class ウィンドウテスト
                     フォーム.結果ボックス.Text = "_S ULJS-00001" & vbCrLf & "_G Game" & vbCrLf & "_CN0 x" & vbCrLf & "_NWR 0x20000000 0x00012345 0x00000063"
                     メッセージを閉じて実行(AddressOf フォーム.PMEtanボタン.PerformClick)
                 End Using
-                Assert.Equal("_CN0 x" & vbCrLf & "_NWR 0x20000000 0x00012345 0x00000063" & vbCrLf & "_END" & vbCrLf,
+                Assert.Equal(行("_CN0 x", "_NWR 0x20000000 0x00012345 0x00000063", "_END"),
                              IO.File.ReadAllText("code/cwc_conv/ULJS-00001.txt"))
             End Sub)
     End Sub
