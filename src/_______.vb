@@ -132,8 +132,9 @@ Module ゆーてぃりてぃ
         Dim Value As Long = 0
         Dim Pos As Integer
         For Pos = 0 To Length - 1
-            ' Bytes are combined least significant first: bytes 34 12 with Length 2 give &H1234.
-            Value += CLng(配列(開始位置 + Pos)) << (8 * Pos)
+            ' Bytes are combined least significant first unless BigEndian: bytes 34 12 with Length 2
+            ' give &H1234, or with BigEndian &H3412.
+            Value += CLng(配列(開始位置 + Pos)) << (8 * If(BigEndian, Length - 1 - Pos, Pos))
         Next
         Return Value
     End Function

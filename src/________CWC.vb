@@ -1107,13 +1107,17 @@ Module コード書式変換_CWC
 
     ''' <summary>
     ''' Returns the full path of Name plus .txt inside code/cwc_conv/, or Nothing when the name
-    ''' leads out of that folder, for example through "..". The base resolves against the current
-    ''' directory, not the program folder. Characters that are invalid in a path make Path.Combine
-    ''' or GetFullPath throw, and nothing here catches it.
+    ''' leads out of that folder, for example through "..", or holds characters that are invalid in
+    ''' a path. The base resolves against the current directory, not the program folder.
     ''' </summary>
     Private Function GetCodeFilePath(ByVal Name As String) As String
         Dim BaseDir As String = System.IO.Path.GetFullPath("code/cwc_conv/")
-        Dim FullPath As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(BaseDir, Name + ".txt"))
+        Dim FullPath As String
+        Try
+            FullPath = System.IO.Path.GetFullPath(System.IO.Path.Combine(BaseDir, Name + ".txt"))
+        Catch ex As Exception
+            Return Nothing
+        End Try
         ' The trailing separator on BaseDir keeps a sibling folder such as cwc_conv2 from passing
         ' the prefix test.
         If Not FullPath.StartsWith(BaseDir, StringComparison.OrdinalIgnoreCase) Then Return Nothing

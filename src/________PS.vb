@@ -67,7 +67,7 @@ Module コード書式変換_PS
                                             CalcPMECodeLength = CalcPMECodeLength + 2
                                         Case 1
                                             CalcPMECodeLength = CalcPMECodeLength + 2
-                                        Case 31
+                                        Case &HF
                                             CalcPMECodeLength = CalcPMECodeLength + 1
                                     End Select
                                 Case 5
@@ -97,16 +97,15 @@ Module コード書式変換_PS
                                             CalcPMECodeLength = CalcPMECodeLength + 1
                                     End Select
                                 Case 14
-                                    CalcPMECodeLength = CalcPMECodeLength + 2
+                                    CalcPMECodeLength = CalcPMECodeLength + 1
+                                    If CodeState.Flag1 <= 3 Then CalcPMECodeLength = CalcPMECodeLength + 1
                                 Case 2
-                                    CalcPMECodeLength = CalcPMECodeLength + 2
+                                    If CodeState.Flag1 <= 1 Then CalcPMECodeLength = CalcPMECodeLength + 2
                                 Case 12
                                     Select Case CodeState.CodeType
-                                        Case CT_通常
-
                                         Case CT_ポインタ
 
-                                        Case CT_シリアル
+                                        Case CT_通常, CT_シリアル
                                             CodeState.AddressBuf = CodeState.Address
                                             CodeState.ValueBuf = CodeState.Value - 1
                                             CodeState.CodeType = CT_コピー
@@ -124,8 +123,10 @@ Module コード書式変換_PS
                                     CalcPMECodeLength = CalcPMECodeLength + 3
                                     CodeState.CodeType = CT_通常
                                 Case 4, 6, 7
+                                    CalcPMECodeLength = CalcPMECodeLength + 1
                                     CodeState.CodeType = CT_通常
                                 Case Else
+                                    CalcPMECodeLength = CalcPMECodeLength + 1
                                     CodeState.CodeType = CT_通常
                             End Select
 
@@ -135,6 +136,7 @@ Module コード書式変換_PS
                                     CalcPMECodeLength = CalcPMECodeLength + 3
                                     CodeState.CodeType = CT_通常
                                 Case Else
+                                    CalcPMECodeLength = CalcPMECodeLength + 1
                                     CodeState.CodeType = CT_通常
                             End Select
 
@@ -208,7 +210,7 @@ Module コード書式変換_PS
                                 Case 1
                                     OutString.Append(String.Format("_CPY 0x40100000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CodeState.Address, CodeState.Value))
                                     OutString.Append(String.Format("_PST 0x40000000 0x{0,8:X8} 0x00000000" + vbCrLf, CodeState.Address))
-                                Case 31
+                                Case &HF
                                     OutString.Append(String.Format("_NWR 0x20000000 0x1F{0,6:X6} 0x{1,8:X8}" + vbCrLf, CodeState.Address, CodeState.Value And 255))
                             End Select
                         Case 5
@@ -276,11 +278,9 @@ Module コード書式変換_PS
                             End Select
                         Case 12
                             Select Case CodeState.CodeType
-                                Case CT_通常
-
                                 Case CT_ポインタ
 
-                                Case CT_シリアル
+                                Case CT_通常, CT_シリアル
                                     CodeState.AddressBuf = CodeState.Address
                                     CodeState.ValueBuf = CodeState.Value - 1
                                     CodeState.CodeType = CT_コピー

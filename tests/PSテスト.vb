@@ -24,6 +24,18 @@ Public Class PSテスト
     End Sub
 
     <Fact>
+    Public Sub コピーコード()
+        Assert.Equal(行("_CPY 0x40000000 0x00012000 0x00000000", "_TES 0x00000000 0x00000003 0x00000005", "_CPY 0x20000000 0x00012000 0x00000000", "_PST 0x20000000 0x00012346 0x00000000", "_MLS 0x00000000 0x00000001 0x0002000F"),
+                     PSPAR2PME("D0012000 0005" & vbCrLf & "C2012000 0010" & vbCrLf & "80012346 0000"))
+    End Sub
+
+    <Fact>
+    Public Sub 副種別Fの1型は1F領域へ書く()
+        Assert.Equal(行("_CPY 0x40000000 0x00012000 0x00000000", "_TES 0x00000000 0x00000001 0x00000005", "_NWR 0x20000000 0x1F800010 0x00000012"),
+                     PSPAR2PME("D0012000 0005" & vbCrLf & "1F800010 0012"))
+    End Sub
+
+    <Fact>
     Public Sub 非16進数の行はそのまま写す()
         Assert.Equal(行("XYZ 00FF"), PSPAR2PME("XYZ 00FF"))
     End Sub

@@ -38,6 +38,7 @@ Public Class ゆーてぃりてぃテスト
     <Fact>
     Public Sub 値と文字の変換()
         Assert.Equal(&H1234L, CLng(配列を値に変換(New Byte() {&H34, &H12}, 0, 2, False)))
+        Assert.Equal(&H1234L, CLng(配列を値に変換(New Byte() {&H12, &H34}, 0, 2, True)))
         Assert.Equal(1L, Check_16進数("1A2B"))
         Assert.Equal(0L, Check_16進数("XYZ"))
         Assert.Equal(&H1AL, C言語0x変換("0x1A"))
