@@ -29,7 +29,7 @@ Module ゆーてぃりてぃ
             Return 代替文字
         End If
         ' Each item is followed by a space, so {a,b,c} from position 1 gives "b c ".
-        For P As Object = 先頭位置 + 1 To 配列.length
+        For P As Integer = 先頭位置 + 1 To 配列.length
             NewChar.Append(配列(P - 1))
             NewChar.Append(" ")
         Next

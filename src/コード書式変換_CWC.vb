@@ -187,7 +187,7 @@ Module コード書式変換_CWC
         Dim Result As New System.Text.StringBuilder()
         Dim CodeState As New CodeState_CWC2PME
         CodeState.CodeType = CT_通常
-        Dim i, j As Integer
+        Dim i As Integer
 
         '行数の定数化
         LineLength = CodeStringList.Length - 1
@@ -580,7 +580,7 @@ Module コード書式変換_CWC
         Dim CodeStringList() As String = CodeString.Split({vbLf}, StringSplitOptions.None)
         Dim Result As New System.Text.StringBuilder()
         Dim CodeState As New CodeState_CWC2PAR
-        Dim i, j, k As Integer
+        Dim i, k As Integer
 
         ' TestCount is module state, so it is cleared on every call; a count left from the last
         ' text would otherwise close blocks in this one.

@@ -49,10 +49,10 @@ Module コード書式変換_PS
                     ' Bits 28-31 select the code type, bits 24-27 a subtype, and the low 24 bits
                     ' are the address. For example, 80012345 gives Flag0 8, Flag1 0 and Address
                     ' 0x012345.
-                    CodeState.Flag0 = (CLng(("&H" + LS(Counter)(0))) >> 28) And 15
-                    CodeState.Flag1 = (CLng(("&H" + LS(Counter)(0))) >> 24) And 15
-                    CodeState.Address = CLng(("&H" + LS(Counter)(0))) And 16777215
-                    CodeState.Value = CLng(("&H" + LS(Counter)(1)))
+                    CodeState.Flag0 = (CLng("&H" + LS(Counter)(0)) >> 28) And 15
+                    CodeState.Flag1 = (CLng("&H" + LS(Counter)(0)) >> 24) And 15
+                    CodeState.Address = CLng("&H" + LS(Counter)(0)) And 16777215
+                    CodeState.Value = CLng("&H" + LS(Counter)(1))
 
                     Select Case CodeState.CodeType
                         Case CT_通常
@@ -85,7 +85,7 @@ Module コード書式変換_PS
                                     ' code word, which overlaps Flag1 and the top of Address. It
                                     ' also takes a 16-bit address step: B00A0010 gives LoopCount 9
                                     ' and AddressOffset 0x0010.
-                                    CodeState.LoopCount = ((CLng(("&H" + LS(Counter)(0))) >> 16) And &HFFF) - 1
+                                    CodeState.LoopCount = ((CLng("&H" + LS(Counter)(0)) >> 16) And &HFFF) - 1
                                     CodeState.CodeType = CT_シリアルXT
                                 Case 9
                                     CalcPMECodeLength = CalcPMECodeLength + 2
@@ -163,7 +163,6 @@ Module コード書式変換_PS
         Dim OutString As New System.Text.StringBuilder
 
         Dim Counter As Integer
-        Dim Counter2 As Integer
         Dim Counter3 As Integer
 
         CodeState.CodeType = CT_通常
@@ -186,10 +185,10 @@ Module コード書式変換_PS
                 OutString.Append(LineS(Counter3) + vbCrLf)
                 Continue For
             End If
-            CodeState.Flag0 = (CLng(("&H" + LS(Counter3)(0))) >> 28) And 15
-            CodeState.Flag1 = (CLng(("&H" + LS(Counter3)(0))) >> 24) And 15
-            CodeState.Address = CLng(("&H" + LS(Counter3)(0))) And 16777215
-            CodeState.Value = CLng(("&H" + LS(Counter3)(1)))
+            CodeState.Flag0 = (CLng("&H" + LS(Counter3)(0)) >> 28) And 15
+            CodeState.Flag1 = (CLng("&H" + LS(Counter3)(0)) >> 24) And 15
+            CodeState.Address = CLng("&H" + LS(Counter3)(0)) And 16777215
+            CodeState.Value = CLng("&H" + LS(Counter3)(1))
 
             Select Case CodeState.CodeType
                 Case CT_通常
@@ -223,7 +222,7 @@ Module コード書式変換_PS
                         Case 11
                             CodeState.AddressOffset = CodeState.Address And &HFFFF
                             CodeState.ValueOffset = CodeState.Value And &HFFFF
-                            CodeState.LoopCount = ((CLng(("&H" + LS(Counter3)(0))) >> 16) And &HFFF) - 1
+                            CodeState.LoopCount = ((CLng("&H" + LS(Counter3)(0)) >> 16) And &HFFF) - 1
                             CodeState.CodeType = CT_シリアルXT
                         Case 9
                             OutString.Append(String.Format("_CPY 0x40000000 0x{0,8:X8} 0x00000000" + vbCrLf, CodeState.Address))
