@@ -163,7 +163,6 @@ Module コード書式変換_PS
         Dim OutString As New System.Text.StringBuilder
 
         Dim Counter As Integer
-        Dim Counter3 As Integer
 
         CodeState.CodeType = CT_通常
         LineLength = LineS.Length - 1
@@ -173,22 +172,22 @@ Module コード書式変換_PS
             LS(Counter) = Split(LineS(Counter), " ")
         Next Counter
 
-        For Counter3 = 0 To LineS.Length - 1
+        For Counter = 0 To LineS.Length - 1
             ' Blank lines, titles and any other lines with fewer than two fields are copied
             ' unchanged, each ending in CRLF.
-            If (LS(Counter3).Length < 2) Then
-                OutString.Append(LineS(Counter3) + vbCrLf)
+            If (LS(Counter).Length < 2) Then
+                OutString.Append(LineS(Counter) + vbCrLf)
                 Continue For
             End If
             ' Lines whose first two fields fail the hex check are also copied unchanged.
-            If ((Check_16進数(LS(Counter3)(0)) And Check_16進数(LS(Counter3)(1))) = 0) Then
-                OutString.Append(LineS(Counter3) + vbCrLf)
+            If ((Check_16進数(LS(Counter)(0)) And Check_16進数(LS(Counter)(1))) = 0) Then
+                OutString.Append(LineS(Counter) + vbCrLf)
                 Continue For
             End If
-            CodeState.Flag0 = (CLng("&H" + LS(Counter3)(0)) >> 28) And 15
-            CodeState.Flag1 = (CLng("&H" + LS(Counter3)(0)) >> 24) And 15
-            CodeState.Address = CLng("&H" + LS(Counter3)(0)) And 16777215
-            CodeState.Value = CLng("&H" + LS(Counter3)(1))
+            CodeState.Flag0 = (CLng("&H" + LS(Counter)(0)) >> 28) And 15
+            CodeState.Flag1 = (CLng("&H" + LS(Counter)(0)) >> 24) And 15
+            CodeState.Address = CLng("&H" + LS(Counter)(0)) And 16777215
+            CodeState.Value = CLng("&H" + LS(Counter)(1))
 
             Select Case CodeState.CodeType
                 Case CT_通常
@@ -222,7 +221,7 @@ Module コード書式変換_PS
                         Case 11
                             CodeState.AddressOffset = CodeState.Address And &HFFFF
                             CodeState.ValueOffset = CodeState.Value And &HFFFF
-                            CodeState.LoopCount = ((CLng("&H" + LS(Counter3)(0)) >> 16) And &HFFF) - 1
+                            CodeState.LoopCount = ((CLng("&H" + LS(Counter)(0)) >> 16) And &HFFF) - 1
                             CodeState.CodeType = CT_シリアルXT
                         Case 9
                             OutString.Append(String.Format("_CPY 0x40000000 0x{0,8:X8} 0x00000000" + vbCrLf, CodeState.Address))
@@ -238,16 +237,16 @@ Module コード書式変換_PS
                                     ' The skip count covers the output of the next two input
                                     ' lines. A 5-type line followed by a 3-type line counts as 0 +
                                     ' 3 = 3 lines, so the whole loop is skipped.
-                                    OutString.Append(String.Format("_TES 0x00000000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 65535))
+                                    OutString.Append(String.Format("_TES 0x00000000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 65535))
                                 Case 1
                                     OutString.Append(String.Format("_CPY 0x40000000 0x{0,8:X8} 0x00000000" + vbCrLf, CodeState.Address))
-                                    OutString.Append(String.Format("_TES 0x00100000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 65535))
+                                    OutString.Append(String.Format("_TES 0x00100000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 65535))
                                 Case 2
                                     OutString.Append(String.Format("_CPY 0x40000000 0x{0,8:X8} 0x00000000" + vbCrLf, CodeState.Address))
-                                    OutString.Append(String.Format("_TES 0x00300000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 65535))
+                                    OutString.Append(String.Format("_TES 0x00300000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 65535))
                                 Case 3
                                     OutString.Append(String.Format("_CPY 0x40000000 0x{0,8:X8} 0x00000000" + vbCrLf, CodeState.Address))
-                                    OutString.Append(String.Format("_TES 0x00400000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 65535))
+                                    OutString.Append(String.Format("_TES 0x00400000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 65535))
                                 Case 4
                                     OutString.Append(String.Format("_PAD 0x00000000 0x00000001 0x{0,8:X8}" + vbCrLf, CodeState.Value And 65535))
                             End Select
@@ -257,13 +256,13 @@ Module コード書式変換_PS
                             OutString.Append(String.Format("_CPY 0x20000000 0x{0,8:X8} 0x00000000" + vbCrLf, CodeState.Address))
                             Select Case CodeState.Flag1
                                 Case 0
-                                    OutString.Append(String.Format("_TES 0x00000000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 255))
+                                    OutString.Append(String.Format("_TES 0x00000000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 255))
                                 Case 1
-                                    OutString.Append(String.Format("_TES 0x00100000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 255))
+                                    OutString.Append(String.Format("_TES 0x00100000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 255))
                                 Case 2
-                                    OutString.Append(String.Format("_TES 0x00300000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 255))
+                                    OutString.Append(String.Format("_TES 0x00300000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 255))
                                 Case 3
-                                    OutString.Append(String.Format("_TES 0x00400000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter3 + 1, 1), CodeState.Value And 255))
+                                    OutString.Append(String.Format("_TES 0x00400000 0x{0,8:X8} 0x{1,8:X8}" + vbCrLf, CalcPMECodeLength(Counter + 1, 1), CodeState.Value And 255))
                             End Select
 
                         Case 2
@@ -307,10 +306,10 @@ Module コード書式変換_PS
                             OutString.Append(String.Format("_MLS 0x00000000 0x{0,8:X8} 0x0002{1,4:X4}" + vbCrLf, CodeState.AddressOffset, CodeState.LoopCount))
                             CodeState.CodeType = CT_通常
                         Case 4, 6, 7
-                            OutString.Append(LineS(Counter3) + "書式エラー" + vbCrLf)
+                            OutString.Append(LineS(Counter) + "書式エラー" + vbCrLf)
                             CodeState.CodeType = CT_通常
                         Case Else
-                            OutString.Append(LineS(Counter3) + "書式エラー" + vbCrLf)
+                            OutString.Append(LineS(Counter) + "書式エラー" + vbCrLf)
                             CodeState.CodeType = CT_通常
                     End Select
                 ' The B-type loop accepts only a 1-type follow-up, which is written as a 16-bit
@@ -323,7 +322,7 @@ Module コード書式変換_PS
                             OutString.Append(String.Format("_MLS 0x00000000 0x{0,8:X8} 0x0002{1,4:X4}" + vbCrLf, CodeState.AddressOffset, CodeState.LoopCount))
                             CodeState.CodeType = CT_通常
                         Case Else
-                            OutString.Append(LineS(Counter3) + "書式エラー" + vbCrLf)
+                            OutString.Append(LineS(Counter) + "書式エラー" + vbCrLf)
                             CodeState.CodeType = CT_通常
                     End Select
                 Case CT_コピー
@@ -332,7 +331,7 @@ Module コード書式変換_PS
                     OutString.Append(String.Format("_MLS 0x00000000 0x00000001 0x0002{0,4:X4}" + vbCrLf, CodeState.ValueBuf))
                     CodeState.CodeType = CT_通常
             End Select
-        Next Counter3
+        Next Counter
 
         Return OutString.ToString
     End Function
